@@ -56,7 +56,7 @@ Namespace Objets.ManifElevage
             ' The keeper fields are blanked when there is no movement, or when the latest movement
             ' has an exit date, meaning the animal has left that herd.
             If arsMvtCourant Is Nothing OrElse arsMvtCourant.DateSortie <> Nothing Then
-                bov.NumeroTiersDetenteur = Nothing
+                bov.NumeroCheptelDetenteur = Nothing
                 bov.NomCheptelDetenteur = String.Empty
                 bov.Adr1CheptelDetenteur = String.Empty
                 bov.Adr2CheptelDetenteur = String.Empty
@@ -67,7 +67,7 @@ Namespace Objets.ManifElevage
 
             ' The herd number is kept even when its coordinates are missing. Only the name and
             ' address fields are blanked then.
-            bov.NumeroTiersDetenteur = arsMvtCourant.NumeroCheptel
+            bov.NumeroCheptelDetenteur = arsMvtCourant.NumeroCheptel
             Dim adr = arsMvtCourant.CoordonneesCheptel
             If adr IsNot Nothing Then
                 bov.NomCheptelDetenteur = adr.Destinataire1
@@ -383,7 +383,7 @@ Namespace Objets.ManifElevage
                             bov.TypePerformanceLaitiere = "XX"
                     End Select
 
-                Case Arsoe.Sexe.Male
+                Case Arsoe.Sexe.Mâle
                     bov.CodeCategorie = "MA"
 
                 Case Arsoe.Sexe.Inconnu

@@ -21,14 +21,14 @@ Namespace Editions.Documents.ManifElevage
 			End Get
 		End Property
 
-		Protected Overrides Sub OnLoadingDocuments(e As Editions.LoadingDocumentsInteropEventArgs)
+		Protected Overrides Sub OnLoadingDocuments(e As GallaTor.Objets.Editions.LoadingDocumentsInteropEventArgs)
 			MyBase.OnLoadingDocuments(e)
 			ArgumentNullException.ThrowIfNull(e)
 
 			e.ModeleFileName = IO.Path.Combine(ModeleDirectory.FullName, "ManifElevage", "Panneau Veau Limousine.doc")
 		End Sub
 
-		Protected Overrides Sub OnDocumentBeginWriteData(e As Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
+		Protected Overrides Sub OnDocumentBeginWriteData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
 			ArgumentNullException.ThrowIfNull(e)
 			With e.DataEntity
 				If (.RaceSujet IsNot Nothing AndAlso .RaceSujet.CodeRace = "34" AndAlso .CodeCategorie = "VX") Then
@@ -55,14 +55,14 @@ Namespace Editions.Documents.ManifElevage
 			End Get
 		End Property
 
-		Protected Overrides Sub OnLoadingDocuments(e As Editions.LoadingDocumentsInteropEventArgs)
+		Protected Overrides Sub OnLoadingDocuments(e As GallaTor.Objets.Editions.LoadingDocumentsInteropEventArgs)
 			MyBase.OnLoadingDocuments(e)
 			ArgumentNullException.ThrowIfNull(e)
 
 			e.ModeleFileName = IO.Path.Combine(ModeleDirectory.FullName, "ManifElevage", "Panneau Simmental - Performances.doc")
 		End Sub
 
-		Protected Overrides Sub OnDocumentBeginWriteData(e As Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
+		Protected Overrides Sub OnDocumentBeginWriteData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
 			ArgumentNullException.ThrowIfNull(e)
 			With e.DataEntity
 				If (.RaceSujet IsNot Nothing AndAlso .RaceSujet.CodeRace = "35" AndAlso ((.CodeCategorie = "VL") Or (.CodeCategorie = "GL") Or (.CodeCategorie = "VT"))) Then
@@ -89,14 +89,14 @@ Namespace Editions.Documents.ManifElevage
 			End Get
 		End Property
 
-		Protected Overrides Sub OnLoadingDocuments(e As Editions.LoadingDocumentsInteropEventArgs)
+		Protected Overrides Sub OnLoadingDocuments(e As GallaTor.Objets.Editions.LoadingDocumentsInteropEventArgs)
 			MyBase.OnLoadingDocuments(e)
 			ArgumentNullException.ThrowIfNull(e)
 
 			e.ModeleFileName = IO.Path.Combine(ModeleDirectory.FullName, "ManifElevage", "Panneau Simmental - Présentation.doc")
 		End Sub
 
-		Protected Overrides Sub OnDocumentBeginWriteData(e As Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
+		Protected Overrides Sub OnDocumentBeginWriteData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
 			ArgumentNullException.ThrowIfNull(e)
 			With e.DataEntity
 				If (.RaceSujet IsNot Nothing AndAlso .RaceSujet.CodeRace = "35" AndAlso .CodeCategorie = "BP") Then
@@ -123,14 +123,14 @@ Namespace Editions.Documents.ManifElevage
 			End Get
 		End Property
 
-		Protected Overrides Sub OnLoadingDocuments(e As Editions.LoadingDocumentsInteropEventArgs)
+		Protected Overrides Sub OnLoadingDocuments(e As GallaTor.Objets.Editions.LoadingDocumentsInteropEventArgs)
 			MyBase.OnLoadingDocuments(e)
 			ArgumentNullException.ThrowIfNull(e)
 
 			e.ModeleFileName = IO.Path.Combine(ModeleDirectory.FullName, "ManifElevage", "Panneau Rouge des prés - Présentation.doc")
 		End Sub
 
-		Protected Overrides Sub OnDocumentBeginWriteData(e As Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
+		Protected Overrides Sub OnDocumentBeginWriteData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
 			ArgumentNullException.ThrowIfNull(e)
 			With e.DataEntity
 				If (.RaceSujet IsNot Nothing AndAlso .RaceSujet.CodeRace = "41" AndAlso .CodeCategorie = "BP") Then
@@ -157,14 +157,14 @@ Namespace Editions.Documents.ManifElevage
 			End Get
 		End Property
 
-		Protected Overrides Sub OnLoadingDocuments(e As Editions.LoadingDocumentsInteropEventArgs)
+		Protected Overrides Sub OnLoadingDocuments(e As GallaTor.Objets.Editions.LoadingDocumentsInteropEventArgs)
 			MyBase.OnLoadingDocuments(e)
 			ArgumentNullException.ThrowIfNull(e)
 
 			e.ModeleFileName = IO.Path.Combine(ModeleDirectory.FullName, "ManifElevage", "Panneau Montbéliarde - Performances.doc")
 		End Sub
 
-		Protected Overrides Sub OnDocumentBeginWriteData(e As Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
+		Protected Overrides Sub OnDocumentBeginWriteData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
 			ArgumentNullException.ThrowIfNull(e)
 			With e.DataEntity
 				If (.RaceSujet IsNot Nothing AndAlso .RaceSujet.CodeRace = "46" AndAlso ((.CodeCategorie = "VL") Or (.CodeCategorie = "GL") Or (.CodeCategorie = "VT"))) Then
@@ -191,14 +191,14 @@ Namespace Editions.Documents.ManifElevage
 			End Get
 		End Property
 
-		Protected Overrides Sub OnLoadingDocuments(e As Editions.LoadingDocumentsInteropEventArgs)
+		Protected Overrides Sub OnLoadingDocuments(e As GallaTor.Objets.Editions.LoadingDocumentsInteropEventArgs)
 			MyBase.OnLoadingDocuments(e)
 			ArgumentNullException.ThrowIfNull(e)
 
 			e.ModeleFileName = IO.Path.Combine(ModeleDirectory.FullName, "ManifElevage", "Panneau Montbéliarde - Présentation.doc")
 		End Sub
 
-		Protected Overrides Sub OnDocumentBeginWriteData(e As Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
+		Protected Overrides Sub OnDocumentBeginWriteData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
 			ArgumentNullException.ThrowIfNull(e)
 			With e.DataEntity
 				If (.RaceSujet IsNot Nothing AndAlso .RaceSujet.CodeRace = "46" AndAlso .CodeCategorie = "BP") Then
@@ -225,14 +225,14 @@ Namespace Editions.Documents.ManifElevage
 			End Get
 		End Property
 
-		Protected Overrides Sub OnLoadingDocuments(e As Editions.LoadingDocumentsInteropEventArgs)
+		Protected Overrides Sub OnLoadingDocuments(e As GallaTor.Objets.Editions.LoadingDocumentsInteropEventArgs)
 			MyBase.OnLoadingDocuments(e)
 			ArgumentNullException.ThrowIfNull(e)
 
 			e.ModeleFileName = IO.Path.Combine(ModeleDirectory.FullName, "ManifElevage", "Panneau Veau Montbéliarde.doc")
 		End Sub
 
-		Protected Overrides Sub OnDocumentBeginWriteData(e As Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
+		Protected Overrides Sub OnDocumentBeginWriteData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
 			ArgumentNullException.ThrowIfNull(e)
 			With e.DataEntity
 				If (.RaceSujet IsNot Nothing AndAlso .RaceSujet.CodeRace = "46" AndAlso .CodeCategorie = "VX") Then
@@ -259,14 +259,14 @@ Namespace Editions.Documents.ManifElevage
 			End Get
 		End Property
 
-		Protected Overrides Sub OnLoadingDocuments(e As Editions.LoadingDocumentsInteropEventArgs)
+		Protected Overrides Sub OnLoadingDocuments(e As GallaTor.Objets.Editions.LoadingDocumentsInteropEventArgs)
 			MyBase.OnLoadingDocuments(e)
 			ArgumentNullException.ThrowIfNull(e)
 
 			e.ModeleFileName = IO.Path.Combine(ModeleDirectory.FullName, "ManifElevage", "Panneau Vosgienne - Performances.doc")
 		End Sub
 
-		Protected Overrides Sub OnDocumentBeginWriteData(e As Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
+		Protected Overrides Sub OnDocumentBeginWriteData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
 			ArgumentNullException.ThrowIfNull(e)
 			With e.DataEntity
 				If (.RaceSujet IsNot Nothing AndAlso .RaceSujet.CodeRace = "57" AndAlso ((.CodeCategorie = "VL") Or (.CodeCategorie = "GL")) AndAlso (.TypePerformanceLaitiere <> "XX")) Then
@@ -293,14 +293,14 @@ Namespace Editions.Documents.ManifElevage
 			End Get
 		End Property
 
-		Protected Overrides Sub OnLoadingDocuments(e As Editions.LoadingDocumentsInteropEventArgs)
+		Protected Overrides Sub OnLoadingDocuments(e As GallaTor.Objets.Editions.LoadingDocumentsInteropEventArgs)
 			MyBase.OnLoadingDocuments(e)
 			ArgumentNullException.ThrowIfNull(e)
 
 			e.ModeleFileName = IO.Path.Combine(ModeleDirectory.FullName, "ManifElevage", "Panneau Vosgienne - Présentation.doc")
 		End Sub
 
-		Protected Overrides Sub OnDocumentBeginWriteData(e As Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
+		Protected Overrides Sub OnDocumentBeginWriteData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
 			ArgumentNullException.ThrowIfNull(e)
 			With e.DataEntity
 				If (.RaceSujet IsNot Nothing AndAlso .RaceSujet.CodeRace = "57" AndAlso ((.CodeCategorie <> "VL" And .CodeCategorie <> "GL") Or (.TypePerformanceLaitiere = "XX")) AndAlso String.IsNullOrEmpty(.NumeroOrdre)) Then
@@ -327,14 +327,14 @@ Namespace Editions.Documents.ManifElevage
 			End Get
 		End Property
 
-		Protected Overrides Sub OnLoadingDocuments(e As Editions.LoadingDocumentsInteropEventArgs)
+		Protected Overrides Sub OnLoadingDocuments(e As GallaTor.Objets.Editions.LoadingDocumentsInteropEventArgs)
 			MyBase.OnLoadingDocuments(e)
 			ArgumentNullException.ThrowIfNull(e)
 
 			e.ModeleFileName = IO.Path.Combine(ModeleDirectory.FullName, "ManifElevage", "Panneau Vosgienne - Présentation avec num catalogue.doc")
 		End Sub
 
-		Protected Overrides Sub OnDocumentBeginWriteData(e As Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
+		Protected Overrides Sub OnDocumentBeginWriteData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
 			ArgumentNullException.ThrowIfNull(e)
 			With e.DataEntity
 				If (.RaceSujet IsNot Nothing AndAlso .RaceSujet.CodeRace = "57" AndAlso ((.CodeCategorie <> "VL" And .CodeCategorie <> "GL") Or (.TypePerformanceLaitiere = "XX")) AndAlso String.IsNullOrEmpty(.NumeroOrdre)) Then
@@ -367,14 +367,14 @@ Namespace Editions.Documents.ManifElevage
 			End Get
 		End Property
 
-		Protected Overrides Sub OnLoadingDocuments(e As Editions.LoadingDocumentsInteropEventArgs)
+		Protected Overrides Sub OnLoadingDocuments(e As GallaTor.Objets.Editions.LoadingDocumentsInteropEventArgs)
 			MyBase.OnLoadingDocuments(e)
 			ArgumentNullException.ThrowIfNull(e)
 
 			e.ModeleFileName = IO.Path.Combine(ModeleDirectory.FullName, "ManifElevage", "Panneau PrimHolstein - Performances.doc")
 		End Sub
 
-		Protected Overrides Sub OnDocumentBeginWriteData(e As Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
+		Protected Overrides Sub OnDocumentBeginWriteData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
 			ArgumentNullException.ThrowIfNull(e)
 			With e.DataEntity
 				If (.RaceSujet IsNot Nothing AndAlso .RaceSujet.CodeRace = "66" AndAlso ((.CodeCategorie = "VL") Or (.CodeCategorie = "GL") Or (.CodeCategorie = "VT"))) Then
@@ -401,14 +401,14 @@ Namespace Editions.Documents.ManifElevage
 			End Get
 		End Property
 
-		Protected Overrides Sub OnLoadingDocuments(e As Editions.LoadingDocumentsInteropEventArgs)
+		Protected Overrides Sub OnLoadingDocuments(e As GallaTor.Objets.Editions.LoadingDocumentsInteropEventArgs)
 			MyBase.OnLoadingDocuments(e)
 			ArgumentNullException.ThrowIfNull(e)
 
 			e.ModeleFileName = IO.Path.Combine(ModeleDirectory.FullName, "ManifElevage", "Panneau PrimHolstein - Présentation.doc")
 		End Sub
 
-		Protected Overrides Sub OnDocumentBeginWriteData(e As Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
+		Protected Overrides Sub OnDocumentBeginWriteData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
 			ArgumentNullException.ThrowIfNull(e)
 			With e.DataEntity
 				If (.RaceSujet IsNot Nothing AndAlso .RaceSujet.CodeRace = "66" AndAlso .CodeCategorie = "BP") Then
@@ -435,14 +435,14 @@ Namespace Editions.Documents.ManifElevage
 			End Get
 		End Property
 
-		Protected Overrides Sub OnLoadingDocuments(e As Editions.LoadingDocumentsInteropEventArgs)
+		Protected Overrides Sub OnLoadingDocuments(e As GallaTor.Objets.Editions.LoadingDocumentsInteropEventArgs)
 			MyBase.OnLoadingDocuments(e)
 			ArgumentNullException.ThrowIfNull(e)
 
 			e.ModeleFileName = IO.Path.Combine(ModeleDirectory.FullName, "ManifElevage", "Panneau Veau PrimHolstein.doc")
 		End Sub
 
-		Protected Overrides Sub OnDocumentBeginWriteData(e As Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
+		Protected Overrides Sub OnDocumentBeginWriteData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
 			ArgumentNullException.ThrowIfNull(e)
 			With e.DataEntity
 				If (.RaceSujet IsNot Nothing AndAlso .RaceSujet.CodeRace = "66" AndAlso .CodeCategorie = "VX") Then
@@ -469,14 +469,14 @@ Namespace Editions.Documents.ManifElevage
 			End Get
 		End Property
 
-		Protected Overrides Sub OnLoadingDocuments(e As Editions.LoadingDocumentsInteropEventArgs)
+		Protected Overrides Sub OnLoadingDocuments(e As GallaTor.Objets.Editions.LoadingDocumentsInteropEventArgs)
 			MyBase.OnLoadingDocuments(e)
 			ArgumentNullException.ThrowIfNull(e)
 
 			e.ModeleFileName = IO.Path.Combine(ModeleDirectory.FullName, "ManifElevage", "Panneau NonRacial - Performances.doc")
 		End Sub
 
-		Protected Overrides Sub OnDocumentBeginWriteData(e As Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
+		Protected Overrides Sub OnDocumentBeginWriteData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
 			ArgumentNullException.ThrowIfNull(e)
 
 			Dim codeRace As String = "XX"
@@ -523,14 +523,14 @@ Namespace Editions.Documents.ManifElevage
 			End Get
 		End Property
 
-		Protected Overrides Sub OnLoadingDocuments(e As Editions.LoadingDocumentsInteropEventArgs)
+		Protected Overrides Sub OnLoadingDocuments(e As GallaTor.Objets.Editions.LoadingDocumentsInteropEventArgs)
 			MyBase.OnLoadingDocuments(e)
 			ArgumentNullException.ThrowIfNull(e)
 
 			e.ModeleFileName = IO.Path.Combine(ModeleDirectory.FullName, "ManifElevage", "Panneau NonRacial - Présentation.doc")
 		End Sub
 
-		Protected Overrides Sub OnDocumentBeginWriteData(e As Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
+		Protected Overrides Sub OnDocumentBeginWriteData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, Office.Interop.WordDocument))
 			ArgumentNullException.ThrowIfNull(e)
 
 			Dim codeRace As String = "XX"
