@@ -1,5 +1,6 @@
 -- Sample register and show rows for the example (load after the schema: bash .ci/db example/sample.sql).
 INSERT INTO ede.manelv_evenements (IdEvenement, Libelle, DtManifestation) VALUES (1, 'Concours départemental', '2026-09-20');
+SELECT setval(pg_get_serial_sequence('ede.manelv_evenements', 'idevenement'), 1);
 INSERT INTO ede.manelv_criteres (CdEvenement, CodeRace, CodeCategorie, AgeMax, TBMin) VALUES (1, '46', 'VL', 96, 38.0);
 INSERT INTO ede.manelv_criteres (CdEvenement, CodeRace, CodeCategorie) VALUES (1, '66', '--'), (1, '38', '--');
 

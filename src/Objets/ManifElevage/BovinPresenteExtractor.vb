@@ -240,7 +240,7 @@ Namespace Objets.ManifElevage
                     If bov.RacePere Is Nothing AndAlso bov.NumeroPere IsNot Nothing AndAlso bov.NumeroBovin.IsValid Then
                         Dim genPere As Arsoe.BaseGenealogie =
                             Arsoe.Genealogie.Load(bov.NumeroPere)
-                        If genPere Is Nothing Then genPere = Arsoe.GenealogieVosgienne.Load(bov.NumeroBovin)
+                        If genPere Is Nothing Then genPere = Arsoe.GenealogieVosgienne.Load(bov.NumeroPere)
                         If genPere IsNot Nothing Then bov.RacePere = genPere.RaceSujet
                     End If
 
@@ -248,7 +248,7 @@ Namespace Objets.ManifElevage
                     If bov.RaceMere Is Nothing AndAlso bov.NumeroMere IsNot Nothing AndAlso bov.NumeroBovin.IsValid Then
                         Dim genMere As Arsoe.BaseGenealogie =
                             Arsoe.Genealogie.Load(bov.NumeroMere)
-                        If genMere Is Nothing Then genMere = Arsoe.GenealogieVosgienne.Load(bov.NumeroBovin)
+                        If genMere Is Nothing Then genMere = Arsoe.GenealogieVosgienne.Load(bov.NumeroMere)
                         If genMere IsNot Nothing Then bov.RaceMere = genMere.RaceSujet
                     End If
                 Else
