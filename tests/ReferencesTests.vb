@@ -34,7 +34,7 @@ Public Class ReferencesTests
 
     <Fact>
     Public Sub DictionnaireFeboca_AjouteToutesCategories()
-        Db.Exec("INSERT INTO ede.ref_divers VALUES ('FEBOCA', 'VA', 'Vache allaitante', 1)")
+        Db.Exec("INSERT INTO ede.ref_divers VALUES ('FEBOCA', 'VA', 'Vache allaitante', 1) ON CONFLICT DO NOTHING")
         Dim dict = CategorieBovinPresenteDictionary.NewInstance()
         Assert.Equal("[Toute catégorie]", dict("*").LibRef)
         Assert.Equal("Vache allaitante", dict("VA").LibRef)
