@@ -8,7 +8,7 @@ Imports Lordaren.Elevage.Objets.ManifElevage
 
 Friend Module Db
 
-    Private _Next As Long = (Date.UtcNow.Ticks \ TimeSpan.TicksPerSecond) Mod 10000000L * 100
+    Private _Next As Long = (Date.UtcNow.Ticks \ TimeSpan.TicksPerMillisecond) Mod 9000000000L
 
     Friend Sub Exec(sql As String, ParamArray values() As Object)
         Scalar(sql, values)
