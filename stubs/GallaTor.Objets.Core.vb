@@ -101,6 +101,11 @@ Namespace GallaTor.Objets.Core
             _State = state
         End Sub
 
+        ''' <summary>Once gone from the database, an undeleted entity is a new one.</summary>
+        Friend Sub ForgetStoredState()
+            _StateBeforeDelete = DataState.Added
+        End Sub
+
         ''' <summary>The state the entity had before it was marked deleted.</summary>
         Protected ReadOnly Property StateBeforeDelete As DataState
             Get
@@ -246,9 +251,7 @@ Namespace GallaTor.Objets.Core
                     Case DataState.Deleted
                         If StateBeforeDelete <> DataState.Added Then
                             If Not DependanceUpdateBeforeDeleting() OrElse Not DeleteFromDatabase() Then Return False
-                            ' Once gone from the database, an undeleted entity is a new one.
-                            SetDataState(DataState.Added)
-                            SetDataState(DataState.Deleted)
+                            ForgetStoredState()
                         End If
                         Return True
                 End Select
@@ -352,14 +355,15 @@ Namespace GallaTor.Objets.Core
             Return -1
         End Function
 
+        ''' <summary>Until disconnected, the handler hears every read that the data workers make on this thread.</summary>
         Public Shared Sub ConnectDataProcessingEvents(col As Object, dataWorker As Lordaren.Core.Data.NewLordarenDataWorker,
                                                       handler As EventHandler(Of GallaTor.Data.DataProcessingEventArgs))
-            If dataWorker IsNot Nothing AndAlso handler IsNot Nothing Then AddHandler dataWorker.DataProcessing, handler
+            Lordaren.Core.Data.NewLordarenDataWorker.Connect(handler)
         End Sub
 
         Public Shared Sub DisconnectDataProcessingEvents(col As Object, dataWorker As Lordaren.Core.Data.NewLordarenDataWorker,
                                                          handler As EventHandler(Of GallaTor.Data.DataProcessingEventArgs))
-            If dataWorker IsNot Nothing AndAlso handler IsNot Nothing Then RemoveHandler dataWorker.DataProcessing, handler
+            Lordaren.Core.Data.NewLordarenDataWorker.Disconnect(handler)
         End Sub
 
     End Class

@@ -10,7 +10,17 @@ Namespace Lordaren.Core.Data
 
     Public Class NewLordarenDataWorker
 
-        Public Event DataProcessing As EventHandler(Of GallaTor.Data.DataProcessingEventArgs)
+        <ThreadStatic()> Private Shared _Connected As List(Of EventHandler(Of GallaTor.Data.DataProcessingEventArgs))
+
+        Friend Shared Sub Connect(handler As EventHandler(Of GallaTor.Data.DataProcessingEventArgs))
+            If handler Is Nothing Then Return
+            If _Connected Is Nothing Then _Connected = New List(Of EventHandler(Of GallaTor.Data.DataProcessingEventArgs))
+            _Connected.Add(handler)
+        End Sub
+
+        Friend Shared Sub Disconnect(handler As EventHandler(Of GallaTor.Data.DataProcessingEventArgs))
+            If _Connected IsNot Nothing Then _Connected.Remove(handler)
+        End Sub
 
         Public Sub New(connectionString As String)
             Me.ConnectionString = connectionString
@@ -20,10 +30,12 @@ Namespace Lordaren.Core.Data
 
         Public Function GetDataTable(handler As EventHandler(Of GallaTor.Data.DataProcessingEventArgs), commandType As CommandType,
                                      commandText As String, ParamArray parameters() As SqlParameter) As DataTable
+            ' The handler passed here and the connected ones each hear the read once.
+            Dim handlers = If(_Connected, Enumerable.Empty(Of EventHandler(Of GallaTor.Data.DataProcessingEventArgs))).Append(handler).Where(Function(h) h IsNot Nothing).Distinct().ToList()
             Dim e As New GallaTor.Data.DataProcessingEventArgs("Lecture : " & commandText)
-            RaiseEvent DataProcessing(Me, e)
-            ' A handler passed here and not connected to the worker hears the load too.
-            If handler IsNot Nothing AndAlso (DataProcessingEvent Is Nothing OrElse Not DataProcessingEvent.GetInvocationList().Contains(handler)) Then handler(Me, e)
+            For Each h In handlers
+                h(Me, e)
+            Next
             Dim table As New DataTable()
             Using conn As New NpgsqlConnection(ConnectionString), cmd = CreateCommand(conn, commandType, commandText, parameters)
                 conn.Open()

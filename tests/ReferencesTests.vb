@@ -20,7 +20,7 @@ Public Class ReferencesTests
     <Fact>
     Public Sub Categories_LeGestionnaireEntendLeChargement()
         Dim messages As New List(Of String)
-        Dim col = CategorieBovinPresenteCollection.Load(True, Sub(s, e) messages.Add(e.Message))
+        Dim col = CategorieBovinPresenteCollection.Load(Sub(s, e) messages.Add(e.Message))
         Assert.Contains(col, Function(c) c.Code = "BP")
         Assert.Single(messages)
     End Sub
