@@ -23,11 +23,12 @@ Public Class BovinPresenteTests
         Assert.True(bov.SaveToDatabase())
         Assert.Equal(GallaTor.Objets.Core.DataState.Unmodified, bov.DataState)
 
-        Db.Exec("UPDATE ede.manelv_bovins SET AgeMois = 0 WHERE IdBovin = $1", bov.IdBovin)
+        Db.Exec("UPDATE ede.manelv_bovins SET AgeMois = 0, TypePerfLait = 'ML ' WHERE IdBovin = $1", bov.IdBovin)
         Dim lu = BovinPresente.Load(bov.IdBovin)
         Assert.Equal(bov.NumeroBovin, lu.NumeroBovin)
         Assert.Equal(48, lu.AgeMois)
         Assert.Equal("VL 2", lu.CodeCategorieComplet)
+        Assert.Equal("ML", lu.TypePerformanceLaitiere)
         Assert.Equal("Meilleure lactation", lu.LibelleTypePerformanceLaitiere)
         Assert.Equal(8450, lu.PerfLaitProduction305Jours)
         Assert.Equal("GAEC DU RIED", lu.Nom)

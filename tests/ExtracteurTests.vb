@@ -76,7 +76,7 @@ Public Class ExtracteurTests
     End Sub
 
     <Fact>
-    Public Sub Categorie_VacheTarieEtPremiereLactationCourte()
+    Public Sub Categorie_VacheTariePremiereLactationCourteEtNouveauVelage()
         Dim tarie = Vache("66")
         Db.AddLactation(tarie, 2, New DateOnly(2025, 10, 1), 300, 9100, 410, 330)
         Db.AddControle(tarie, 2, New DateOnly(2026, 8, 1), 120, "T")
@@ -95,6 +95,13 @@ Public Class ExtracteurTests
         Assert.Equal(32.5D, bov.PerfLaitProdMeilleurControle)
         Assert.Equal(New DateOnly(2026, 4, 1), bov.PerfLaitDateControle)
         Assert.Equal(0, bov.PerfLaitProduction305Jours)
+
+        Dim revelee = Vache("66")
+        Db.AddLactation(revelee, 1, New DateOnly(2025, 3, 1), 280, 6000, 400, 320)
+        Db.Exec("INSERT INTO ede.arsoe_fingestations VALUES ('A', $1, $2, '2026-06-01')", revelee.CodePays, revelee.NumeroNational)
+        bov = Extraire(revelee)
+        Assert.Equal("VL 2", bov.CodeCategorieComplet)
+        Assert.Equal("ML", bov.TypePerformanceLaitiere)
     End Sub
 
     <Fact>

@@ -92,7 +92,7 @@ Namespace Objets.ManifElevage
             Dim col As AlerteBovinPresenteCollection = NewInstance()
 
             ' Events are connected before the query so the handler receives progress during
-            ' loading. They are disconnected once the collection is filled.
+            ' loading. They are disconnected once the query has returned.
             BaseDataEntityCollection(Of AlerteBovinPresente).ConnectDataProcessingEvents(col, dw, handler)
 
             Dim dTable As DataTable = dw.GetDataTable(handler, CommandType.StoredProcedure,
@@ -101,6 +101,7 @@ Namespace Objets.ManifElevage
                                                        New SqlParameter("@bActifs", bActifs),
                                                        New SqlParameter("@bLevees", bLevees)
                                                       )
+            BaseDataEntityCollection(Of AlerteBovinPresente).DisconnectDataProcessingEvents(col, dw, handler)
 
             ' When the query returns no table, the result is Nothing rather than an empty
             ' collection, so callers must check for it.
@@ -109,8 +110,6 @@ Namespace Objets.ManifElevage
             Else
                 col.Fill(True, dTable)
             End If
-
-            BaseDataEntityCollection(Of AlerteBovinPresente).DisconnectDataProcessingEvents(col, dw, handler)
 
             Return col
         End Function

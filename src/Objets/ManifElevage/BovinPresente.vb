@@ -342,7 +342,7 @@ Namespace Objets.ManifElevage
                 _LibTypePerfLait = String.Empty
             End If
 
-            _TypePerfLait = If(dRow.IsNull("TypePerfLait"), String.Empty, dRow("TypePerfLait").ToString())
+            _TypePerfLait = If(dRow.IsNull("TypePerfLait"), String.Empty, dRow("TypePerfLait").ToString().Trim())
             _PerfLaitNumLact = If(dRow.IsNull("PerfLaitNumLact"), CType(0, Short), CShort(dRow("PerfLaitNumLact")))
             _PerfLaitDureeLact = If(dRow.IsNull("PerfLaitDureeLact"), CType(0, Short), CShort(dRow("PerfLaitDureeLact")))
             _PerfLaitProd305j = If(dRow.IsNull("PerfLaitProd305j"), 0, CInt(dRow("PerfLaitProd305j")))
@@ -546,7 +546,7 @@ Namespace Objets.ManifElevage
         Public ReadOnly Property LibelleCategorieComplet As String
             Get
                 If NumeroLactationEnCours <> 0 Then
-                    Return "{0} {1}".ToFormatInvariant(CodeCategorie, NumeroLactationEnCours)
+                    Return "{0} {1}".ToFormatInvariant(LibelleCategorie, NumeroLactationEnCours)
                 End If
                 Return LibelleCategorie
             End Get

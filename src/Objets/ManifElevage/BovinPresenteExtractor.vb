@@ -340,7 +340,6 @@ Namespace Objets.ManifElevage
                                 Else
                                     numLact = lactEnCours.NumLactation
                                 End If
-                                numLact = lactEnCours.NumLactation
                                 duree = lactEnCours.Duree
                             End If
 

@@ -134,6 +134,7 @@ Namespace Objets.ManifElevage
             ''' load.
             ''' </summary>
             Public Sub New(ByVal queryResult As IEnumerable(Of CategorieBovinPresente))
+                If queryResult Is Nothing Then Exit Sub
                 For Each refCat In queryResult
                     Me.Add(refCat.Code, refCat)
                 Next

@@ -87,6 +87,7 @@ Namespace Objets.ManifElevage
                              RefEdeDiversCollection.LoadExclude(CategorieBovinPresente._CODE_REFERENCE,
                                                                 New String() _
                                                                 {CategorieBovinPresente._CODE_TOUTES_CATEGORIES}))
+            DisconnectDataProcessingEvents(lstReturn, dataHandler, handler)
             If lstRefs Is Nothing Then
                 lstReturn = Nothing
             Else
@@ -97,7 +98,6 @@ Namespace Objets.ManifElevage
                 Next
                 lstReturn = lstReturn
             End If
-            DisconnectDataProcessingEvents(lstReturn, dataHandler, handler)
             Return lstReturn
         End Function
 
