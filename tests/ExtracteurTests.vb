@@ -56,7 +56,7 @@ Public Class ExtracteurTests
     End Sub
 
     <Fact>
-    Public Sub ExtraireBovin_RegistreVosgienEtRacePereParLaGenealogieDuPere()
+    Public Sub ExtraireBovin_RegistreVosgienEtRacesDesParentsParLeurGenealogie()
         Dim pere = Db.NewNumero()
         Db.AddBovin("V", pere, Sexe.Mâle, New DateOnly(2015, 5, 1), "15")
         Dim num = Db.NewNumero()
@@ -67,6 +67,13 @@ Public Class ExtracteurTests
         Assert.Equal("MA", bov.CodeCategorie)
         Assert.Equal("15", bov.CodeRacePere)
         Assert.Equal("57", bov.CodeRaceMere)
+
+        Dim mere = Db.NewNumero()
+        Db.AddBovin("V", mere, Sexe.Femelle, New DateOnly(2016, 5, 1), "35")
+        Dim veau = Db.NewNumero()
+        Db.AddBovin("V", veau, Sexe.Mâle, New DateOnly(2024, 5, 1), "57", mere)
+        Db.Exec("UPDATE ede.arsoe_bovins SET CodeRaceInitial1 = NULL WHERE Bovin = $1", veau.NumeroNational)
+        Assert.Equal("35", Extraire(veau).CodeRaceMere)
 
         Dim taureau = Db.NewNumero()
         Db.AddBovin("A", taureau, Sexe.Mâle, New DateOnly(2015, 5, 1), "66")
