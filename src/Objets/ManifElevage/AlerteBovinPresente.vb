@@ -202,7 +202,7 @@ Namespace Objets.ManifElevage
 
             ' Both Nothing and an empty string are rejected.
             If String.IsNullOrEmpty(_Libelle) Then
-                UserMessage.MessageWarning(WarnTitleSaisieIncomplete, "Le libell� de l'alerte est obligatoire !")
+                UserMessage.MessageWarning(WarnTitleSaisieIncomplete, "Le libellé de l'alerte est obligatoire !")
                 e.Validated = False
             End If
         End Sub
@@ -220,7 +220,7 @@ Namespace Objets.ManifElevage
 
         Public Overrides ReadOnly Property TypeEntiteMetier() As String
             Get
-                Return "Alerte bovin pr�sent�"
+                Return "Alerte bovin présenté"
             End Get
         End Property
 

@@ -5,10 +5,10 @@ Namespace Objets.ManifElevage
     ''' </summary>
     Public NotInheritable Class BovinPresenteExtractor
         Private Sub New()
-            'Impossible de cr�er cette classe
+            'Impossible de créer cette classe
         End Sub
 
-#Region "  M�thodes Publiques  "
+#Region "  Méthodes Publiques  "
 
         ''' <summary>
         ''' Returns Nothing instead of throwing when the event or the animal number is missing or
@@ -197,9 +197,9 @@ Namespace Objets.ManifElevage
             ChargeInfoComplementaires(bov, arsBovin)
         End Sub
 
-#End Region 'M�thodes Publiques
+#End Region 'Méthodes Publiques
 
-#Region "  M�thodes Priv�es  "
+#Region "  Méthodes Privées  "
 
         ''' <summary>
         ''' Fills identity and genealogy from the register record. A missing record clears both, and
@@ -402,7 +402,7 @@ Namespace Objets.ManifElevage
             If bov.NumeroBovin Is Nothing OrElse Not bov.NumeroBovin.IsValid Then Exit Sub
             If obs Is Nothing Then
                 Throw New ArgumentNullException(NameOf(obs),
-                                                "L'observation laiti�re pass�e � la proc�dure <LoadPerformanceLaitiere(ByRef bov As BovinPresente, obs As Ede.Objets.Arsoe.ObservationLaitiere)> ne peut �tre nulle.")
+                                                "L'observation laitière passée à la procédure <LoadPerformanceLaitiere(ByRef bov As BovinPresente, obs As Ede.Objets.Arsoe.ObservationLaitiere)> ne peut être nulle.")
             End If
 
             bov.PerfLaitNumeroLactation = 1
@@ -423,7 +423,7 @@ Namespace Objets.ManifElevage
             If bov.NumeroBovin Is Nothing OrElse Not bov.NumeroBovin.IsValid Then Exit Sub
             If lact Is Nothing Then
                 Throw New ArgumentNullException(NameOf(lact),
-                                                "La lactation pass�e � la proc�dure <LoadPerformanceLaitiere(ByRef bov As BovinPresente, lact As Ede.Objets.Arsoe.BaseLactation)> ne peut �tre nulle.")
+                                                "La lactation passée à la procédure <LoadPerformanceLaitiere(ByRef bov As BovinPresente, lact As Ede.Objets.Arsoe.BaseLactation)> ne peut être nulle.")
             End If
 
             bov.PerfLaitNumeroLactation = lact.NumLactation
@@ -491,6 +491,6 @@ Namespace Objets.ManifElevage
             bov.DateDernierVelage = Nothing
         End Sub
 
-#End Region 'M�thodes Priv�es
+#End Region 'Méthodes Privées
     End Class
 End Namespace

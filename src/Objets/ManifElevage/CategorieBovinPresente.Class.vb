@@ -20,16 +20,16 @@ Namespace Objets.ManifElevage
 
 #End Region 'Constantes
 
-#Region "  Champs Priv�s  "
+#Region "  Champs Privés  "
 
         Private Shared _DicCat As CategorieBovinPresenteDictionary
 
-#End Region 'Champs Priv�s
+#End Region 'Champs Privés
 
 #Region "  Constructeurs  "
 
         Private Sub New()
-            'constructeur priv� pour emp�cher l'instanciation de cette classe
+            'constructeur privé pour empêcher l'instanciation de cette classe
         End Sub
 
         ''' <summary>
@@ -41,7 +41,7 @@ Namespace Objets.ManifElevage
             MyBase.SetOrdre(ref.Ordre)
             If ref.CodeRef <> _CODE_REFERENCE Then
                 Throw New InvalidOperationException(
-                    "Une ref�rence de dont le code est '{0}' ne peut �tre ajout�e � l'objet 'CategorieBovinPresente'".ToFormatInvariant(ref.CodeRef))
+                    "Une reférence de dont le code est '{0}' ne peut être ajoutée à l'objet 'CategorieBovinPresente'".ToFormatInvariant(ref.CodeRef))
             End If
         End Sub
 
@@ -52,7 +52,7 @@ Namespace Objets.ManifElevage
 
 #End Region 'Constructeurs
 
-#Region "  Propri�t�s  "
+#Region "  Propriétés  "
 
         Public Function Copy() As CategorieBovinPresente Implements ICopyable(Of CategorieBovinPresente).Copy
             Return CType(CopyCore(), CategorieBovinPresente)
@@ -60,7 +60,7 @@ Namespace Objets.ManifElevage
 
         Public Overrides ReadOnly Property TypeEntiteMetier() As String
             Get
-                Return "Cat�gorie de bovin pr�sent�"
+                Return "Catégorie de bovin présenté"
             End Get
         End Property
 
@@ -115,7 +115,7 @@ Namespace Objets.ManifElevage
             End Get
         End Property
 
-#End Region 'Propri�t�s
+#End Region 'Propriétés
 
 #Region "  Classe Interne  "
 
@@ -126,7 +126,7 @@ Namespace Objets.ManifElevage
 #Region "  Constructeurs  "
 
             Private Sub New()
-                'constructeur priv� pour emp�cher l'instanciation de cette classe
+                'constructeur privé pour empêcher l'instanciation de cette classe
             End Sub
 
             ''' <summary>
@@ -147,7 +147,7 @@ Namespace Objets.ManifElevage
 
 #End Region 'Constructeurs
 
-#Region "  M�thodes Publiques  "
+#Region "  Méthodes Publiques  "
 
             <System.Security.SecurityCritical()> _
             Public Overrides Sub GetObjectData(ByVal info As System.Runtime.Serialization.SerializationInfo,
@@ -155,15 +155,15 @@ Namespace Objets.ManifElevage
                 MyBase.GetObjectData(info, context)
             End Sub
 
-#End Region 'M�thodes Publiques
+#End Region 'Méthodes Publiques
 
-#Region "  M�thodes Partag�es  "
+#Region "  Méthodes Partagées  "
 
             Public Shared Function Load() As CategorieBovinPresenteDictionary
                 Return New CategorieBovinPresenteDictionary(CategorieBovinPresenteCollection.Load(True))
             End Function
 
-#End Region 'M�thodes Partag�es
+#End Region 'Méthodes Partagées
         End Class
 
 #End Region 'Classe Interne

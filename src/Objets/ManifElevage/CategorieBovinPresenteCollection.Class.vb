@@ -14,8 +14,8 @@ Namespace Objets.ManifElevage
 #Region "  Constructeurs  "
 
         Private Sub New()
-            'constructeur priv� pour ne pas pouvoir instancier cette classe � l'ext�rieur
-            'de cette m�me classe, le New public se fait via la m�thode partag�e Load
+            'constructeur privé pour ne pas pouvoir instancier cette classe à l'extérieur
+            'de cette même classe, le New public se fait via la méthode partagée Load
         End Sub
 
         Private Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo,
@@ -25,7 +25,7 @@ Namespace Objets.ManifElevage
 
 #End Region 'Constructeurs
 
-#Region "  M�thodes Publiques  "
+#Region "  Méthodes Publiques  "
 
         <System.Security.SecurityCritical()> _
         Public Overrides Sub GetObjectData(ByVal info As System.Runtime.Serialization.SerializationInfo,
@@ -33,9 +33,9 @@ Namespace Objets.ManifElevage
             MyBase.GetObjectData(info, context)
         End Sub
 
-#End Region 'M�thodes Publiques
+#End Region 'Méthodes Publiques
 
-#Region "  M�thodes Partag�es  "
+#Region "  Méthodes Partagées  "
 
         Public Shared Function NewInstance() As CategorieBovinPresenteCollection
             Return New CategorieBovinPresenteCollection
@@ -101,6 +101,6 @@ Namespace Objets.ManifElevage
             Return lstReturn
         End Function
 
-#End Region 'M�thodes Partag�es
+#End Region 'Méthodes Partagées
     End Class
 End Namespace

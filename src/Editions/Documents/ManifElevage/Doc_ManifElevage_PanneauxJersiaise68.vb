@@ -3,7 +3,7 @@ Imports Lordaren.Elevage.Objets.ManifElevage
 
 Namespace Editions.Documents.ManifElevage
     ''' <summary>
-    '''Classe Document des panneaux de la race Jersiaise (Mod�le�68)
+    '''Classe Document des panneaux de la race Jersiaise (Modèle 68)
     ''' </summary>
     Friend NotInheritable Class Doc_ManifElevage_PanneauxJersiaise68
 
@@ -12,17 +12,17 @@ Namespace Editions.Documents.ManifElevage
         ''' <summary>
         ''' Initialise une nouvelle instance de la classe <see cref="Doc_ManifElevage_PanneauxJersiaise68"></see>
         ''' </summary>
-        ''' <param name="services">Collection qui fournit un m�canisme pour extraire un objet service.</param>
+        ''' <param name="services">Collection qui fournit un mécanisme pour extraire un objet service.</param>
         Public Sub New(services As IServiceProvider)
             MyBase.New(services, 1)
         End Sub
 
         ''' <summary>
-        ''' Obtient la description du mod�le de document.
+        ''' Obtient la description du modèle de document.
         ''' </summary>
         Public Overrides ReadOnly Property Description As String
             Get
-                Return "Panneau - Race Jersiaise (Mod�le 68)"
+                Return "Panneau - Race Jersiaise (Modèle 68)"
             End Get
         End Property
 
@@ -33,7 +33,7 @@ Namespace Editions.Documents.ManifElevage
         End Property
 
         ''' <summary>
-        ''' D�clenche l'�v�nement correspondant. Permet � une classe d�riv�e de g�rer d'�ventuelles op�rations suite � la d�finition des fichiers d'alimentation et du mod�le.
+        ''' Déclenche l'événement correspondant. Permet à une classe dérivée de gérer d'éventuelles opérations suite à la définition des fichiers d'alimentation et du modèle.
         ''' </summary>
         ''' <param name="e"></param>
         Protected Overrides Sub OnLoadingDocuments(e As GallaTor.Objets.Editions.LoadingDocumentsInteropEventArgs)
@@ -130,9 +130,9 @@ Namespace Editions.Documents.ManifElevage
         End Sub
 
         ''' <summary>
-        ''' D�clenche l'�v�nement correspondant dans l'impression du document.
+        ''' Déclenche l'événement correspondant dans l'impression du document.
         ''' </summary>
-        ''' <param name="e">Param�tres de l'�v�nement.</param>
+        ''' <param name="e">Paramètres de l'événement.</param>
         Protected Overrides Sub OnDocumentResetWrittenData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, GallaTor.Office.Interop.WordDocument))
             ' The reset only defers to the base and marks the event handled.
             MyBase.OnDocumentResetWrittenData(e)

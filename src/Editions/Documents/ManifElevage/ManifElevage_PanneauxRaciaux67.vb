@@ -3,7 +3,7 @@ Imports Lordaren.Elevage.Objets.ManifElevage
 
 Namespace Editions.Documents.ManifElevage
     ''' <summary>
-    ''' Classe Document de base des panneaux raciaux (Mod�le�67)
+    ''' Classe Document de base des panneaux raciaux (Modèle 67)
     ''' </summary>
     Friend MustInherit Class Doc_ManifElevage_Base_PanneauxRaciaux67
 
@@ -12,7 +12,7 @@ Namespace Editions.Documents.ManifElevage
         ''' <summary>
         ''' Initialise une nouvelle instance de la classe <see cref="Doc_ManifElevage_Base_PanneauxRaciaux67"></see> 
         ''' </summary>
-        ''' <param name="services">Collection qui fournit un m�canisme pour extraire un objet service.</param>
+        ''' <param name="services">Collection qui fournit un mécanisme pour extraire un objet service.</param>
         Protected Sub New(services As IServiceProvider)
             ' Only subclasses of this MustInherit class are printed. It fills the fields that
             ' every model 67 sign shares.
@@ -20,7 +20,7 @@ Namespace Editions.Documents.ManifElevage
         End Sub
 
         ''' <summary>
-        ''' D�clenche l'�v�nement correspondant dans l'impression du document.
+        ''' Déclenche l'événement correspondant dans l'impression du document.
         ''' </summary>
         ''' <param name="e"></param>
         Protected Overrides Sub OnDocumentBeginWriteData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, GallaTor.Office.Interop.WordDocument))
@@ -72,7 +72,7 @@ Namespace Editions.Documents.ManifElevage
         End Sub
 
         ''' <summary>
-        ''' D�clenche l'�v�nement correspondant dans l'impression du document.
+        ''' Déclenche l'événement correspondant dans l'impression du document.
         ''' </summary>
         ''' <param name="e"></param>
         Protected Overrides Sub OnDocumentResetWrittenData(e As GallaTor.Objets.Editions.DocumentWriteDataEventArgs(Of BovinPresente, GallaTor.Office.Interop.WordDocument))
@@ -99,7 +99,7 @@ Namespace Editions.Documents.ManifElevage
         ''' <summary>
         ''' Initialise une nouvelle instance de la classe <see cref="Doc_ManifElevage_Base_PanneauxRaciaux67_PerfLait"></see> 
         ''' </summary>
-        ''' <param name="services">Collection qui fournit un m�canisme pour extraire un objet service.</param>
+        ''' <param name="services">Collection qui fournit un mécanisme pour extraire un objet service.</param>
         Protected Sub New(services As IServiceProvider)
             MyBase.New(services)
         End Sub
