@@ -214,7 +214,7 @@ Namespace Objets.ManifElevage
         Public Overrides ReadOnly Property IdentiteEntiteMetier() As String
             Get
                 ' Formatted with invariant culture.
-                Return GallaTor.Extensions.Int32Extensions.ToNumberInvariantString(Me.IdAlerte)
+                Return Me.IdAlerte.ToNumberInvariantString()
             End Get
         End Property
 

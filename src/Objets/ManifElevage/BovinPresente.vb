@@ -304,7 +304,7 @@ Namespace Objets.ManifElevage
             ' The category is trimmed so that comparisons with codes such as "VL", "VT" or "IN"
             ' are exact.
             _CodeCategorie = dRow("Categorie").ToString().Trim()
-            _NumLactEnCours = If(dRow.IsNull("NumLactEnCours"), CType(0, Short), CShort(dRow("NumLactEnCours")))
+            _NumLactEnCours = If(dRow.IsNull("NumLactEnCours"), 0S, CShort(dRow("NumLactEnCours")))
 
             _NumeroBovin = New IdentifiantBovin(dRow("CpBovin").ToString, dRow("Bovin").ToString)
             _Sexe = CType(CInt(dRow("Sexe")), Sexe)
@@ -342,9 +342,8 @@ Namespace Objets.ManifElevage
                 _LibTypePerfLait = String.Empty
             End If
 
-            _TypePerfLait = If(dRow.IsNull("TypePerfLait"), String.Empty, dRow("TypePerfLait").ToString().Trim())
-            _PerfLaitNumLact = If(dRow.IsNull("PerfLaitNumLact"), CType(0, Short), CShort(dRow("PerfLaitNumLact")))
-            _PerfLaitDureeLact = If(dRow.IsNull("PerfLaitDureeLact"), CType(0, Short), CShort(dRow("PerfLaitDureeLact")))
+            _PerfLaitNumLact = If(dRow.IsNull("PerfLaitNumLact"), 0S, CShort(dRow("PerfLaitNumLact")))
+            _PerfLaitDureeLact = If(dRow.IsNull("PerfLaitDureeLact"), 0S, CShort(dRow("PerfLaitDureeLact")))
             _PerfLaitProd305j = If(dRow.IsNull("PerfLaitProd305j"), 0, CInt(dRow("PerfLaitProd305j")))
             _PerfLaitTB305j = If(dRow.IsNull("PerfLaitTB305j"), 0D, CDec(dRow("PerfLaitTB305j")))
             _PerfLaitTA305j = If(dRow.IsNull("PerfLaitTA305j"), 0D, CDec(dRow("PerfLaitTA305j")))

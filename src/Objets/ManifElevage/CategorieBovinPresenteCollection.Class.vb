@@ -96,7 +96,6 @@ Namespace Objets.ManifElevage
                 For Each objRef In lstRefs
                     lstReturn.Add(New CategorieBovinPresente(objRef))
                 Next
-                lstReturn = lstReturn
             End If
             Return lstReturn
         End Function
