@@ -20,7 +20,7 @@ Imports Lordaren.Elevage.Objets.ManifElevage
 Namespace Objets.ManifElevage
 
     ''' <summary>
-    ''' An alert attached to a presented animal. An alert is raised when DateLevee holds a date, and
+    ''' An alert attached to a presented animal. An alert is lifted when DateLevee holds a date, and
     ''' is active while DateLevee is the default DateOnly.
     ''' </summary>
     <Serializable()>
@@ -319,7 +319,7 @@ Namespace Objets.ManifElevage
 
         Public ReadOnly Property EstLevee As Boolean
             Get
-                ' The default DateOnly means the alert has not been raised. Nothing assigned to
+                ' The default DateOnly means the alert has not been lifted. Nothing assigned to
                 ' DateLevee therefore reactivates the alert.
                 Return (Me.DateLevee <> Nothing)
             End Get
@@ -431,7 +431,7 @@ Namespace Objets.ManifElevage
 #Region " Méthodes métiers "
 
         ''' <summary>
-        ''' Does nothing when the alert is already raised, so the original date and user are kept.
+        ''' Does nothing when the alert is already lifted, so the original date and user are kept.
         ''' </summary>
         Public Sub LeverAlerte()
             If Not Me.EstLevee Then

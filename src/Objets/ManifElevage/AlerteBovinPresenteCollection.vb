@@ -57,8 +57,8 @@ Namespace Objets.ManifElevage
 #Region " Shared methods "
 
         ''' <summary>
-        ''' LoadAll asks for both active and raised alerts. LoadActifs asks only for active ones,
-        ''' and LoadLevees only for raised ones.
+        ''' LoadAll asks for both active and lifted alerts. LoadActifs asks only for active ones,
+        ''' and LoadLevees only for lifted ones.
         ''' </summary>
         Public Shared Function LoadAll(bov As BovinPresente) As AlerteBovinPresenteCollection
             Return InternalLoad(bov, True, True, Nothing)
